@@ -277,7 +277,7 @@ Public Class frmAttachments
             Trace.WriteLine($"Error in '{GetCurrentMethodInfo().Item1}': " & ex.Message, K_ThisPluginTraceCategory)
             Me.SetError(ex.Message)
         Finally
-            Me.RefreshBlobList()
+            Me.RefreshBlobList(False)
         End Try
 
     End Sub
@@ -357,7 +357,7 @@ Public Class frmAttachments
         Dim strFilename As String
         Try
             'Open file selection dialog
-            Using oDialog As New OpenFileDialog()
+            Using oDialog As New OpenFileDialog() With {.Multiselect = True}
                 If oDialog.ShowDialog() = DialogResult.OK Then
                     For Each strFilename In oDialog.FileNames
                         Dim oFI As New System.IO.FileInfo(strFilename)
