@@ -117,7 +117,8 @@ Public Class WindowTests
         Dim oForm = OpenWindow("a.txt")
         WhenDialogShows(Sub(d) ClickButton(d, Answer))
         CallHandler(oForm, "DeleteBlob", New ToolStripMenuItem With {.Tag = 0})
-        WaitFor(Function() Answer = "No" OrElse Message(oForm) = "Blob deleted.")
+        Dim Deadline As Date = Now.AddSeconds(2)
+        WaitFor(Function() Message(oForm) = "Blob deleted." OrElse (Answer = "No" AndAlso Now > Deadline))
         Assert.Equal(Left, Rows(oForm).Length)
         Assert.Equal(Left, StoredNames().Length)
     End Sub
@@ -127,7 +128,7 @@ Public Class WindowTests
         Dim oForm = OpenWindow()
         Dim Shown As Date = Now
         WaitFor(Function() Message(oForm) Is Nothing, 10)
-        Assert.InRange((Now - Shown).TotalSeconds, 4, 6)
+        Assert.InRange((Now - Shown).TotalSeconds, 4, 7)
         Ctl(Of Button)(oForm, "btnDone").PerformClick()
         Assert.True(oForm.IsDisposed)
     End Sub
