@@ -51,13 +51,17 @@ Namespace J2Azure
 
         ''' <summary>Writes the blob to the file and returns the file.</summary>
         Public Async Function AzDownloadFileAsync(ConnectionString As String, Container As String, oBlobFile As clsAzureBlobFile, oFile As FileInfo) As Task(Of FileInfo)
-            Await New BlobContainerClient(ConnectionString, Container).GetBlobClient(oBlobFile.oBlob.Name).DownloadToAsync(oFile.FullName)
+            Await BlobClientOf(ConnectionString, Container, oBlobFile).DownloadToAsync(oFile.FullName)
             oFile.Refresh()
             Return oFile
         End Function
 
         Public Async Function AzDeleteBlobAsync(ConnectionString As String, Container As String, oBlobFile As clsAzureBlobFile) As Task
-            Await New BlobContainerClient(ConnectionString, Container).GetBlobClient(oBlobFile.oBlob.Name).DeleteAsync()
+            Await BlobClientOf(ConnectionString, Container, oBlobFile).DeleteAsync()
+        End Function
+
+        Private Function BlobClientOf(ConnectionString As String, Container As String, oBlobFile As clsAzureBlobFile) As BlobClient
+            Return New BlobContainerClient(ConnectionString, Container).GetBlobClient(oBlobFile.oBlob.Name)
         End Function
     End Module
 End Namespace

@@ -50,9 +50,14 @@ Public Class WindowTests
         Assert.Equal(DragDropEffects.None, Raise("OnDragEnter", New DataObject(DataFormats.Text, "text")))
         Assert.Equal(DragDropEffects.Copy, Raise("OnDragEnter", New DataObject(DataFormats.FileDrop, Files)))
         Raise("OnDragDrop", New DataObject(DataFormats.FileDrop, Files))
+        AssertUploaded(oForm, "File attached")
+    End Sub
+
+    ''' <summary>Both made files are stored and listed, and the upload's own message shows.</summary>
+    Private Sub AssertUploaded(oForm As frmAttachments, ExpectedMessage As String)
         WaitFor(Function() Rows(oForm).Length = 2)
         Assert.Equal({"a.txt", "b.txt"}, StoredNames())
-        Assert.Equal("File attached", Message(oForm))
+        Assert.Equal(ExpectedMessage, Message(oForm))
     End Sub
 
     <Fact>
@@ -64,9 +69,7 @@ Public Class WindowTests
                             ClickButton(d, "Open")
                         End Sub)
         CallHandler(oForm, "AttachFile")
-        WaitFor(Function() Rows(oForm).Length = 2)
-        Assert.Equal({"a.txt", "b.txt"}, StoredNames())
-        Assert.Equal("File(s) attached.", Message(oForm))
+        AssertUploaded(oForm, "File(s) attached.")
     End Sub
 
     <Fact>
@@ -74,8 +77,7 @@ Public Class WindowTests
         Dim oForm = OpenWindow()
         Clipboard.SetDataObject(New DataObject(DataFormats.FileDrop, MakeFiles("a.txt", "b.txt")))
         CallHandler(oForm, "PasteAttachment")
-        WaitFor(Function() Rows(oForm).Length = 2)
-        Assert.Equal({"a.txt", "b.txt"}, StoredNames())
+        AssertUploaded(oForm, "File(s) attached.")
     End Sub
 
     <Fact>
