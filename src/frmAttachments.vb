@@ -112,7 +112,7 @@ Public Class frmAttachments
             End Select
 
             ' get the item text brush
-            Dim itemTextBrush As Brush = New Pen(Me.ForeColor()).Brush
+            Dim itemTextBrush As Brush = New SolidBrush(Me.ForeColor())
 
             ' Offset the x position of the text to account for the icon
             Dim itemTextOffsetX As Integer = 32
@@ -124,9 +124,13 @@ Public Class frmAttachments
 
             ' Print the text with the new font to graphic
             e.Graphics.DrawString(ItemText, Me.Font(), itemTextBrush, New RectangleF(e.Bounds.X + itemTextOffsetX, e.Bounds.Y, e.Bounds.Width, e.Bounds.Height), stringFormat)
+            itemTextBrush.Dispose()
+            stringFormat.Dispose()
 
             ' outline each rectangle
-            e.Graphics.DrawPath(System.Drawing.Pens.Black, Me.GetPath(e))
+            Using oPath As Drawing2D.GraphicsPath = Me.GetPath(e)
+                e.Graphics.DrawPath(System.Drawing.Pens.Black, oPath)
+            End Using
 
             ' draw the icon to the left of the text
             Try
@@ -212,6 +216,8 @@ Public Class frmAttachments
                 cms.Items.Add(New ToolStripMenuItem("Delete", ModuleLibrary.GetResourceImage(enumImages.img_bg01_Delete, New Size(16, 16)), AddressOf DeleteBlob) With {.Tag = index})
             End If
 
+            ' Disposed after the clicked item's handler has started, as each right click builds a new menu.
+            AddHandler cms.Closed, Sub() cms.BeginInvoke(New MethodInvoker(AddressOf cms.Dispose))
             cms.Show(Control.MousePosition)
 
         End If
@@ -365,9 +371,9 @@ Public Class frmAttachments
                             Await AzUploadFileAsync(AzSASUrlGetConnectionString(Me.oPI._Settings.BlobSASURL), Project_Public.oApp.AppIntegrity.AppSerialNo.Left(9), Me.VirtualDir, oFI)
                         End If
                     Next
+                    Me.SetMessage("File(s) attached.")
                 End If
             End Using
-            Me.SetMessage("File(s) attached.")
         Catch ex As Exception
             Trace.WriteLine($"Error in '{GetCurrentMethodInfo().Item1}' function: " & ex.Message, K_ThisPluginTraceCategory)
             Me.SetError(ex.Message)
@@ -383,6 +389,7 @@ Public Class frmAttachments
             ' clipboard is not reused by a later copy.
             Dim OS As System.IO.DirectoryInfo = Project_Public.oApp.AppFilesAndFolders.Folder(clsAppFilesAndFoldersNoApp.enumAppFolder.TempClipboard).GetUniqueSubDir()
             Dim oFI As System.IO.FileInfo = Await DownloadSelectedBlob(OS)
+            If oFI Is Nothing Then Exit Sub ' DownloadSelectedBlob has shown its error.
             Clipboard.SetFileDropList(New Specialized.StringCollection From {oFI.FullName})
             Me.SetMessage("Blob copied to clipboard")
         Catch ex As Exception
