@@ -180,17 +180,17 @@ Public Class TransactionAttachmentsPlugin
         ' Settings are read from the host once and kept for this object's lifetime; later calls,
         ' even after EditSettings saves, use this cached copy.
         If _Settings Is Nothing Then
-            Dim handler As New PluginSettingsEventArgs() With {
+            Dim oE As New PluginSettingsEventArgs() With {
                 .SettingAction = PluginSettingsEventArgs.enumSettingAction.GetSetting,
             .Plugin=Me, .SettingName="General"
             }
-            RaiseSettingAction(handler)
+            RaiseSettingAction(oE)
             ' A missing setting is an error here, so SortOrder, Enabled and UsePlugin all throw
             ' when the host has no stored value.
-            If handler.SettingValue Is Nothing Then
+            If oE.SettingValue Is Nothing Then
                 Throw New Exception("Could not get Settigns for this Plugin!")
             End If
-            _Settings = clsPluginSettings.DeserializeFromXML(handler.SettingValue)
+            _Settings = clsPluginSettings.DeserializeFromXML(oE.SettingValue)
         End If
     End Sub
 

@@ -183,17 +183,17 @@ Public Class frmAttachments
         Return path
     End Function
 
-    Private Sub AuditObject_MeasureItem(sender As Object, e As MeasureItemEventArgs) Handles lbBlobItems.MeasureItem
+    Private Sub lbBlobItems_MeasureItem(sender As Object, e As MeasureItemEventArgs) Handles lbBlobItems.MeasureItem
         ' OwnerDrawVariable needs this handler; every row is 32 px high, which the 32 px text
         ' offset in DrawItem matches.
         e.ItemHeight = 32
     End Sub
 
     ''' <summary>
-    ''' Wired to MouseUp. A right click first selects the row under the cursor because Copy and
-    ''' Download act on SelectedItem.
+    ''' A right click first selects the row under the cursor because Copy and Download act on
+    ''' SelectedItem.
     ''' </summary>
-    Private Sub lbBlobItems_MouseClick(sender As Object, e As MouseEventArgs) Handles lbBlobItems.MouseUp
+    Private Sub lbBlobItems_MouseUp(sender As Object, e As MouseEventArgs) Handles lbBlobItems.MouseUp
         'show rightclick context menu
         If e.Button = MouseButtons.Right Then
             Dim cms As New ContextMenuStrip
@@ -387,8 +387,8 @@ Public Class frmAttachments
         Try
             ' A fresh subfolder per copy keeps same-named files apart, and the path handed to the
             ' clipboard is not reused by a later copy.
-            Dim OS As System.IO.DirectoryInfo = Project_Public.oApp.AppFilesAndFolders.Folder(clsAppFilesAndFoldersNoApp.enumAppFolder.TempClipboard).GetUniqueSubDir()
-            Dim oFI As System.IO.FileInfo = Await DownloadSelectedBlob(OS)
+            Dim oFolder As System.IO.DirectoryInfo = Project_Public.oApp.AppFilesAndFolders.Folder(clsAppFilesAndFoldersNoApp.enumAppFolder.TempClipboard).GetUniqueSubDir()
+            Dim oFI As System.IO.FileInfo = Await DownloadSelectedBlob(oFolder)
             If oFI Is Nothing Then Exit Sub ' DownloadSelectedBlob has shown its error.
             Clipboard.SetFileDropList(New Specialized.StringCollection From {oFI.FullName})
             Me.SetMessage("Blob copied to clipboard")
