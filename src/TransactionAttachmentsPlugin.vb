@@ -26,8 +26,7 @@ Public Class TransactionAttachmentsPlugin
             ' For example, company "01", code "SI" and reference "1001" give "01/SI_1001", one
             ' folder per company and document.
             Dim VirtualDir As String = $"{CoNo}/{oTranHead.THTranCode}_{oTranHead.THDocRef}"
-            Dim HeadingText As String = $"{oTranHead.ToString3}"
-            Dim oAtt As New frmAttachments() With {.oPI=Me, .AppSerial=AppSerial, .VirtualDir=VirtualDir, .HeaderText=HeadingText}
+            Dim oAtt As New frmAttachments() With {.oPI=Me, .AppSerial=AppSerial, .VirtualDir=VirtualDir, .HeaderText=oTranHead.ToString3}
             ' Show is modeless and returns at once, so this Try covers only building and opening
             ' the form.
             oAtt.Show()

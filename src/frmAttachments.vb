@@ -59,8 +59,6 @@ Public Class frmAttachments
     Private ReadOnly Property DirLevel As Integer
         Get
             If _DirLevel < 0 Then
-                ' Nothing in the shown code reads DirLevel; any change to how it is computed is
-                ' not exercised here.
                 _DirLevel = New Uri(Me.VirtualDir.EnsureStartsWith("//")).Segments.Count + 1
             End If
             Return _DirLevel
@@ -159,9 +157,9 @@ Public Class frmAttachments
 
         Dim offset As Integer = 10
         Dim diameter As Integer = 10
-        Dim x As Integer = e.Bounds.X + 0
+        Dim x As Integer = e.Bounds.X
         Dim endX As Integer = e.Bounds.X + e.Bounds.Width - (offset + 1)
-        Dim y As Integer = e.Bounds.Y + 0
+        Dim y As Integer = e.Bounds.Y
         Dim endY As Integer = e.Bounds.Y + e.Bounds.Height - (diameter + 1)
 
         ' Set up path
@@ -296,8 +294,7 @@ Public Class frmAttachments
             If Me.lbBlobItems.SelectedItem Is Nothing Then Exit Sub
             ' DownloadSelectedBlob reports its own errors and returns Nothing on failure, hence
             ' the Nothing check below.
-            Dim oFile As Task(Of System.IO.FileInfo) = DownloadSelectedBlob(Project_Public.oApp.AppFilesAndFolders.Folder(clsAppFilesAndFoldersNoApp.enumAppFolder.Temp))
-            Dim Result As System.IO.FileInfo = Await oFile
+            Dim Result As System.IO.FileInfo = Await DownloadSelectedBlob(Project_Public.oApp.AppFilesAndFolders.Folder(clsAppFilesAndFoldersNoApp.enumAppFolder.Temp))
             If Result IsNot Nothing Then
                 If Result.Exists Then
                     ' Open the downloaded file using the default application
